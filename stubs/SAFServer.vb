@@ -1,10 +1,6 @@
 ' Stand-in for the application server: the connection (ISAFConnect), the server object behind
 ' ISAFConnect.Parent, the generic record object that GetISAFObjectImpl gives, its fields and the
 ' params tree. It keeps the rows of a query in memory and works on PostgreSQL through Npgsql.
-Imports System.Data
-Imports Mellaria.SAF.SAFParamsTypeLib
-Imports Mellaria.SAF.SAFTypeLibNET
-Imports Npgsql
 
 Namespace SAFServer
 

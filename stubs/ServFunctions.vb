@@ -1,9 +1,5 @@
 ' Stand-in for the application server's helper module ServFunctions: the params tree, codes,
 ' uniqueness checks and the re-pointing of references when records are merged.
-Imports System.Data
-Imports Mellaria.SAF.SAFParamsTypeLib
-Imports Mellaria.SAF.SAFServer
-Imports Mellaria.SAF.SAFTypeLibNET
 
 Public Module ServFunctions
 
