@@ -24,6 +24,13 @@ Namespace SAFServer
             Return table
         End Function
 
+        ''' <summary>The first value of the first row, Nothing when there is no row.</summary>
+        Friend Function Value(sql As String, ParamArray values() As Object) As Object
+            Using cn As New NpgsqlConnection(mConnectionString), cmd As NpgsqlCommand = Command(cn, sql, values)
+                Return cmd.ExecuteScalar()
+            End Using
+        End Function
+
         Friend Function Execute(sql As String, ParamArray values() As Object) As Integer
             Using cn As New NpgsqlConnection(mConnectionString), cmd As NpgsqlCommand = Command(cn, sql, values)
                 Return cmd.ExecuteNonQuery()
@@ -40,8 +47,7 @@ Namespace SAFServer
         End Function
 
         Private Function OptionValue(section As String, name As String, defaultValue As Object) As Object
-            Dim t As DataTable = Rows("SELECT VALUE FROM SAFOPTION WHERE lower(SECTION)=lower(@p0) AND lower(NAME)=lower(@p1)", section, name)
-            Return If(t.Rows.Count = 0, defaultValue, t.Rows(0)(0))
+            Return If(Value("SELECT VALUE FROM SAFOPTION WHERE lower(SECTION)=lower(@p0) AND lower(NAME)=lower(@p1)", section, name), defaultValue)
         End Function
 
         Public ReadOnly Property Parent As ISAFServer Implements ISAFConnect.Parent
@@ -96,8 +102,7 @@ Namespace SAFServer
         End Function
 
         Public Function Translate(key As String, Optional language As SAFLanguageEnum = SAFLanguageEnum.ldDefault, Optional fallback As SAFLanguageEnum = SAFLanguageEnum.ldApplication) As String Implements ISAFServer.Translate
-            Dim t As DataTable = mConnect.Rows("SELECT VALUE FROM SAFTRANSLATION WHERE lower(NAME)=lower(@p0)", key)
-            Return If(t.Rows.Count = 0, key, CStr(t.Rows(0)(0)))
+            Return CStr(If(mConnect.Value("SELECT VALUE FROM SAFTRANSLATION WHERE lower(NAME)=lower(@p0)", key), key))
         End Function
 
         Public Function newISAFParams() As ISAFParams Implements ISAFServer.newISAFParams
@@ -426,9 +431,8 @@ Namespace SAFServer
             Next
             Try
                 If row.IsNew Then
-                    Dim t As DataTable = Db.Rows("INSERT INTO " & SAFType & " (" & String.Join(", ", columns) & ") VALUES (" &
-                                                 String.Join(", ", columns.Select(Function(c, i) "@p" & i)) & ") RETURNING ID", values.ToArray())
-                    row.Values(FieldIndex("ID")) = CInt(t.Rows(0)(0))
+                    row.Values(FieldIndex("ID")) = CInt(Db.Value("INSERT INTO " & SAFType & " (" & String.Join(", ", columns) & ") VALUES (" &
+                                                 String.Join(", ", columns.Select(Function(c, i) "@p" & i)) & ") RETURNING ID", values.ToArray()))
                 Else
                     values.Add(row.Values(FieldIndex("ID")))
                     Db.Execute("UPDATE " & SAFType & " SET " & String.Join(", ", columns.Select(Function(c, i) c & "=@p" & i)) &

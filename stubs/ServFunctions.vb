@@ -36,9 +36,8 @@ Public Module ServFunctions
         Dim isNew As Boolean = CBool(obj.Attributes(ISAFObjectAttributeEnum.sbNewRecord))
         For Each f As SAFField In DirectCast(obj.Fields, SAFFields).Items
             If f.IndexType = IndexTypeEnum.ixUnique Then
-                Dim t As DataTable = db.Rows("SELECT COUNT(*) FROM " & obj.SAFType & " WHERE lower(" & f.Name & ")=lower(@p0)" &
-                                             If(isNew, "", " AND ID<>@p1"), CStr(obj.Field(f.Name)), If(isNew, 0, CInt(obj.Field("ID"))))
-                If CLng(t.Rows(0)(0)) > 0 Then
+                If CLng(db.Value("SELECT COUNT(*) FROM " & obj.SAFType & " WHERE lower(" & f.Name & ")=lower(@p0)" &
+                                   If(isNew, "", " AND ID<>@p1"), CStr(obj.Field(f.Name)), If(isNew, 0, CInt(obj.Field("ID"))))) > 0 Then
                     Return obj.SAFConnect.Parent.Translate(f.Name) & " - " & obj.SAFConnect.Parent.Translate("Err_MustBeUnique")
                 End If
             End If
@@ -55,14 +54,14 @@ Public Module ServFunctions
         Dim db As SAFConnection = DirectCast(obj.SAFConnect, SAFConnection)
         Try
             Dim targetID As Integer = CInt(Val(ParamsValue(params, "TargetID")))
-            If CLng(db.Rows("SELECT COUNT(*) FROM " & obj.SAFType & " WHERE ID=@p0", targetID).Rows(0)(0)) = 0 Then
+            If CLng(db.Value("SELECT COUNT(*) FROM " & obj.SAFType & " WHERE ID=@p0", targetID)) = 0 Then
                 obj.Attributes(ISAFObjectAttributeEnum.sbErrorDescription) = obj.SAFType & " " & targetID & " not found."
                 Return False
             End If
             If obj.Parent Is Nothing Then Return True
             Dim dependencies As Object(,) = obj.Parent.Attributes(ISAFObjectAttributeEnum.sbDependencies)
             For i As Integer = 0 To dependencies.GetUpperBound(0)
-                If Not IsDBNull(db.Rows("SELECT to_regclass(@p0)::text", dependencies(i, 0)).Rows(0)(0)) Then
+                If Not IsDBNull(db.Value("SELECT to_regclass(@p0)::text", dependencies(i, 0))) Then
                     db.Execute("UPDATE " & dependencies(i, 0) & " SET " & dependencies(i, 1) & "=@p0 WHERE " & dependencies(i, 1) & "=@p1", targetID, sourceID)
                 End If
             Next
@@ -75,7 +74,7 @@ Public Module ServFunctions
 
     ''' <summary>True when row memberID exists in table.</summary>
     Public Function CheckCategory(connect As ISAFConnect, table As String, memberID As Integer, categoryID As Integer) As Boolean
-        Return CLng(DirectCast(connect, SAFConnection).Rows("SELECT COUNT(*) FROM " & table & " WHERE ID=@p0", memberID).Rows(0)(0)) > 0
+        Return CLng(DirectCast(connect, SAFConnection).Value("SELECT COUNT(*) FROM " & table & " WHERE ID=@p0", memberID)) > 0
     End Function
 
 End Module
