@@ -58,12 +58,13 @@ Imports Mellaria.SAF.ServFunctions
 
         strError = CheckUniqueFields(mData)
         ' Every rejection takes the same steps: cancel the edit, clear sbSaveParams, return False,
-        ' and put the message on the inner object's sbErrorDescription.
+        ' and put the message on the inner object's sbErrorDescription and on this object's.
         If (strError <> "") Then
             CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.sbSaveParams) = False
             Update = False
             mData.Attributes(ISAFObjectAttributeEnum.sbErrorDescription) = strError
+            mErrorDescription = strError
             Exit Function
         End If
 
@@ -82,6 +83,7 @@ Imports Mellaria.SAF.ServFunctions
                 ' translated uniqueness error.
                 strError = mSAFConnect.Parent.Translate("IdentityCode", SAFLanguageEnum.ldDefault, SAFLanguageEnum.ldApplication) & " - " & mSAFConnect.Parent.Translate("Err_MustBeUnique", SAFLanguageEnum.ldDefault, SAFLanguageEnum.ldApplication)
                 mData.Attributes(ISAFObjectAttributeEnum.sbErrorDescription) = strError
+                mErrorDescription = strError
                 r = Nothing
                 Exit Function
             End If
@@ -91,11 +93,11 @@ Imports Mellaria.SAF.ServFunctions
 
         Update = mData.Update
 
-        ' This runs after mData.Update whatever that call returned. It copies Code and DXCode to
-        ' every WRPerson row whose IDEREmployee equals this record's ID as it stands after the
-        ' save. Single quotes are doubled and the N prefix keeps the literals Unicode, so O'Neil
+        ' This runs only when mData.Update succeeded. It copies Code and DXCode to every WRPerson
+        ' row whose IDEREmployee equals this record's ID as it stands after the save. Single
+        ' quotes are doubled and the N prefix keeps the literals Unicode, so O'Neil
         ' is written as N'O''Neil'.
-        mSAFConnect.ExecuteSQL("UPDATE WRPerson SET " &
+        If Update Then mSAFConnect.ExecuteSQL("UPDATE WRPerson SET " &
                                "Code=N'" & Replace(mData.Field("Code"), "'", "''") & "', DXCode=N'" & Replace(mData.Field("DXCode"), "'", "''") & "' WHERE IDEREmployee=" & mData.Field("ID"), SQLExecuteEnum.seDefault)
 
     End Function
@@ -156,11 +158,12 @@ Imports Mellaria.SAF.ServFunctions
         Dim lngTargetWorkerID As Integer
         Dim oTargetParams As SAFParamsTypeLib.ISAFParams
         Dim blnClear As Boolean
+        Dim blnFailed As Boolean
         AggregateRecords = False
-        ' blnClear is reset to True for each non-zero source ID. The final result and the audit
-        ' log therefore follow only the last non-zero source processed. If no source ID is
-        ' non-zero, blnClear keeps its initial False and the function returns False. Example:
-        ' sources 5 and 7, where 5 fails and 7 succeeds, returns True.
+        ' blnClear is reset to True for each non-zero source ID and gates that source's payroll
+        ' person delete; blnFailed keeps any failure, so the result and the audit log need every
+        ' source to succeed. If no source ID is non-zero, blnClear keeps its initial False and the
+        ' function returns False. Example: sources 5 and 7, where 5 fails and 7 succeeds, returns False.
         For Each p As SAFParamsTypeLib.ISAFParams In ServFunctions.ParamsObject(Params, "ID")
             lngSourceID = ServFunctions.ParamsValue(p, "")
             If (lngSourceID <> 0) Then
@@ -217,10 +220,11 @@ Imports Mellaria.SAF.ServFunctions
                     End If
 
                 End If
+                If Not blnClear Then blnFailed = True
             End If
         Next p
 
-        If (blnClear) Then
+        If (blnClear AndAlso Not blnFailed) Then
             ' The log is written only when GetAudit returns 4, and only if the target row still
             ' exists. It carries the target's Code.
             If (mSAFConnect.GetAudit(0, "REGISTER", SAFType, 0, 4) = 4) Then
@@ -1007,8 +1011,7 @@ Imports Mellaria.SAF.ServFunctions
                     Return aDependencies
 
                 Case ISAFObjectAttributeEnum.sbErrorDescription
-                    ' This returns mErrorDescription, which IsValid and OnDelete set. Update
-                    ' writes its messages to the inner object's attribute instead.
+                    ' This returns mErrorDescription, which IsValid, OnDelete and a refused Update set.
                     Return mErrorDescription
 
                 Case ISAFObjectAttributeEnum.sbWrite

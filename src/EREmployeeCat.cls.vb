@@ -22,7 +22,7 @@ Public Class EREmployeeCat
     Private mData As ISAFObject
     Private mParent As ISAFObject
     ''' <summary>
-    ''' Holds the last message set by IsValid. It is returned through the ErrorText attribute.
+    ''' Holds the last message set by IsValid or a refused Update. It is returned through the ErrorText attribute.
     ''' </summary>
     Private mErrorDescription As String = ""
 
@@ -301,11 +301,12 @@ Public Class EREmployeeCat
         Dim strCheckUniqueFields As String
         strCheckUniqueFields = CheckUniqueFields(mData)
         ' On a duplicate, the pending edit is cancelled and the duplicate message is stored on the
-        ' data layer as a non-exception error. mData.Update is never reached.
+        ' data layer as a non-exception error and on this object. mData.Update is never reached.
         If strCheckUniqueFields <> "" Then
             ISAFObject_CancelUpdate()
             mData.Attributes(ISAFObjectAttributeEnum.SAFAttribExceptionError) = False
             mData.Attributes(ISAFObjectAttributeEnum.SAFAttribErrorText) = strCheckUniqueFields
+            mErrorDescription = strCheckUniqueFields
             ISAFObject_Update = False
             Exit Function
         End If
@@ -514,8 +515,7 @@ Public Class EREmployeeCat
                     Return codeReferences
 
                 Case ISAFObjectAttributeEnum.SAFAttribErrorText
-                    ' Returns only the text set by IsValid. Text stored on the data layer, as
-                    ' Update does, is read through the data layer's own attributes.
+                    ' Returns the text set by IsValid or a refused Update.
                     Return mErrorDescription
 
                 Case ISAFObjectAttributeEnum.SAFAttribReadOnly

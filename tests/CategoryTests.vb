@@ -17,6 +17,7 @@ Public Class CategoryTests
         Assert.True(Add(c, "K1"))
         Assert.Equal(Of Object)(36, Len(Value("SELECT DXCODE FROM EREMPLOYEECAT")))
         Assert.False(Add(c, "k1"))
+        Assert.Equal(Of Object)("Code - must be unique", c.Attributes(ISAFObjectAttributeEnum.SAFAttribErrorText))
         Assert.Equal(Of Object)(1, Value("SELECT COUNT(*) FROM EREMPLOYEECAT"))
     End Sub
 

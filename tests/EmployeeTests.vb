@@ -46,6 +46,9 @@ Public Class EmployeeTests
         Assert.Equal(Of Object)(5, e.Field("SYS_FLAGS"))
         Assert.Equal(Of Object)("E2", Value("SELECT CODE FROM WRPERSON"))
         Assert.Equal(Of Object)(e.Field("DXCode"), Value("SELECT DXCODE FROM WRPERSON"))
+        e.Field("Code") = New String("E"c, 128)
+        Assert.False(e.Update())
+        Assert.Equal(Of Object)("E2", Value("SELECT CODE FROM WRPERSON"))
     End Sub
 
     <Fact> Public Sub UpdateRegisterXMLSetsDXCodeToCode()
