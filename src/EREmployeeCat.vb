@@ -31,19 +31,19 @@ Public Class EREmployeeCat
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     ' RETURN: True if object is correctly initialized, false otherwise
     '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-    Private ReadOnly Property isISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
+    Private ReadOnly Property ISAFObject_IsValid() As Boolean Implements ISAFObject.IsValid
         Get
             ' The data layer's own error text is copied so that the ErrorText attribute of this
             ' object reports it.
             If Not mData.IsValid Then
                 mErrorDescription = mData.Attributes(ISAFObjectAttributeEnum.SAFAttribErrorText)
-                isISAFObject_IsValid = False
+                ISAFObject_IsValid = False
                 Exit Property
             End If
 
             ' With no current record there is nothing to validate, so it counts as valid.
             If mData.EOF Then
-                isISAFObject_IsValid = True
+                ISAFObject_IsValid = True
                 Exit Property
             End If
 
@@ -53,7 +53,7 @@ Public Class EREmployeeCat
                 ' error text.
                 mErrorDescription = mSAFConnect.Parent.Translate("Code", SAFLanguageEnum.SAFLangCurrent, SAFLanguageEnum.SAFLanguageDefault) & _
                                             mSAFConnect.Parent.Translate("Err_MustHaveAValue", SAFLanguageEnum.SAFLangCurrent, SAFLanguageEnum.SAFLanguageDefault)
-                isISAFObject_IsValid = False
+                ISAFObject_IsValid = False
                 Exit Property
             End If
 
@@ -62,22 +62,22 @@ Public Class EREmployeeCat
             ' A record whose ID is 0 has no relation rows to check yet, so it skips the category
             ' check.
             If CInt(mData.Field("ID")) <> 0 Then
-                Dim noteRowObj As ISAFObject = mSAFConnect.Parent.InitObject("SELECT ID" & strCategory & " FROM " & Me.SAFType & "Rel WHERE ID" & Me.SAFType & "=" & mData.Field("ID"), "", "", "", SAFRecordSetType.SAFRecordSetForwardOnly)
-                Do While Not noteRowObj.EOF
+                Dim relationRowObj As ISAFObject = mSAFConnect.Parent.InitObject("SELECT ID" & strCategory & " FROM " & Me.SAFType & "Rel WHERE ID" & Me.SAFType & "=" & mData.Field("ID"), "", "", "", SAFRecordSetType.SAFRecordSetForwardOnly)
+                Do While Not relationRowObj.EOF
                     ' Each related row is checked against this record's ID. The first row that
                     ' fails stops the loop and makes the record invalid.
-                    If Not CheckCategory(mSAFConnect, strCategory, noteRowObj.Field("ID" & strCategory), mData.Field("ID")) Then
+                    If Not CheckCategory(mSAFConnect, strCategory, relationRowObj.Field("ID" & strCategory), mData.Field("ID")) Then
                         mErrorDescription = mSAFConnect.Parent.Translate("Err_CatName", SAFLanguageEnum.SAFLangCurrent, SAFLanguageEnum.SAFLanguageDefault) & " " & _
                             mSAFConnect.Parent.Translate("Err_CatRel", SAFLanguageEnum.SAFLangCurrent, SAFLanguageEnum.SAFLanguageDefault)
-                        isISAFObject_IsValid = False
-                        noteRowObj = Nothing
+                        ISAFObject_IsValid = False
+                        relationRowObj = Nothing
                         Exit Property
                     End If
-                    noteRowObj.NextRec()
+                    relationRowObj.NextRec()
                 Loop
-                noteRowObj = Nothing
+                relationRowObj = Nothing
             End If
-            isISAFObject_IsValid = True
+            ISAFObject_IsValid = True
 
         End Get
 
@@ -124,7 +124,7 @@ Public Class EREmployeeCat
         AggregateRecords = RetVal
     End Function
 
-    Private Function isISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
+    Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
 
         ' When no params are passed, new ones are created and pID is stored under "ID". That is
         ' where AggregateRecords looks for record IDs. The params are ByRef, so the caller gets
@@ -138,10 +138,10 @@ Public Class EREmployeeCat
 
         Select Case name
             Case "AggregateRecords"
-                isISAFObject_Execute = AggregateRecords(params)
+                ISAFObject_Execute = AggregateRecords(params)
             Case Else
                 ' Every other name goes to the data layer, with pID always passed as 0.
-                isISAFObject_Execute = mData.Execute(name, params, 0)
+                ISAFObject_Execute = mData.Execute(name, params, 0)
         End Select
     End Function
 #End Region
@@ -352,8 +352,8 @@ Public Class EREmployeeCat
         ISAFObject_Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function ISAFObject_Find1(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDefault) As Boolean Implements ISAFObject.Find
-        ISAFObject_Find1 = mData.Find(vFind, direction)
+    Private Function ISAFObject_Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDefault) As Boolean Implements ISAFObject.Find
+        ISAFObject_Find = mData.Find(vFind, direction)
     End Function
 
 
@@ -362,9 +362,9 @@ Public Class EREmployeeCat
     End Function
 
 
-    Private ReadOnly Property ISAFObject_linkproperty() As SAFTypeLibNET.ISAFProperty Implements SAFTypeLibNET.ISAFObject.LinkProperty
+    Private ReadOnly Property ISAFObject_LinkProperty() As SAFTypeLibNET.ISAFProperty Implements SAFTypeLibNET.ISAFObject.LinkProperty
         Get
-            ISAFObject_linkproperty = mData.LinkProperty
+            ISAFObject_LinkProperty = mData.LinkProperty
         End Get
     End Property
     Private Function ISAFObject_GetRows(Optional ByVal rows As Integer = -1, Optional ByVal start As Object = Nothing, Optional ByVal fields As Object = Nothing, Optional ByVal includeBookmarks As Boolean = True) As Object Implements SAFTypeLibNET.ISAFObject.GetRows
@@ -442,16 +442,16 @@ Public Class EREmployeeCat
         End Get
     End Property
 
-    Private Property ISAFObject_BookMark() As Object Implements ISAFObject.Bookmark
+    Private Property ISAFObject_Bookmark() As Object Implements ISAFObject.Bookmark
         Get
-            ISAFObject_BookMark = mData.Bookmark
+            ISAFObject_Bookmark = mData.Bookmark
         End Get
         Set(ByVal RHS As Object)
             mData.Bookmark = RHS
         End Set
     End Property
 
-    Private Property ISAFObject_Attribute(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
+    Private Property ISAFObject_Attributes(ByVal index As ISAFObjectAttributeEnum) As Object Implements ISAFObject.Attributes
         Get
             Select Case index
                 ' The clustered and primary index is on ID. CODE and DXCODE each get a unique
