@@ -88,7 +88,7 @@ Public Class EREmployeeCat
     ''' True only if every merge succeeded.
     ''' </summary>
     Function AggregateRecords(ByRef Params As ISAFParams) As Object
-        Dim RetVal As Object = False
+        AggregateRecords = False
         Dim objID As Integer
         Dim parameter As ISAFParams
 
@@ -118,10 +118,8 @@ Public Class EREmployeeCat
                 objEREmployeeCat = Nothing
             End If
 
-            RetVal = True
+            AggregateRecords = True
         End If
-
-        AggregateRecords = RetVal
     End Function
 
     Private Function ISAFObject_Execute(ByVal name As String, Optional ByRef params As ISAFParams = Nothing, Optional ByVal pID As Integer = 0) As Object Implements ISAFObject.Execute
