@@ -153,9 +153,9 @@ Imports Mellaria.SAF.ServFunctions
     Public Function AggregateRecords(ByRef Params As SAFParamsTypeLib.ISAFParams) As Object
 
         Dim lngSourceID As Integer
-        Dim lngTargetID As Integer
-        Dim rMain As ISAFObject
         Dim lngTargetWorkerID As Integer
+        Dim rMain As ISAFObject
+        Dim lngSourceWorkerID As Integer
         Dim oTargetParams As SAFParamsTypeLib.ISAFParams
         Dim blnClear As Boolean
         Dim blnFailed As Boolean
@@ -168,43 +168,43 @@ Imports Mellaria.SAF.ServFunctions
             lngSourceID = ServFunctions.ParamsValue(p, "")
             If (lngSourceID <> 0) Then
                 blnClear = True
+                lngSourceWorkerID = 0
                 lngTargetWorkerID = 0
-                lngTargetID = 0
 
                 ' Only the first WRPerson row linked to the source is used. With no row,
-                ' lngTargetWorkerID stays 0 and the payroll merge is skipped.
+                ' lngSourceWorkerID stays 0 and the payroll merge is skipped.
                 rMain = mSAFConnect.Parent.InitObject("SELECT ID FROM WRPerson WHERE IDEREmployee=" & lngSourceID)
-                If Not rMain.EOF Then lngTargetWorkerID = rMain.Field("ID")
+                If Not rMain.EOF Then lngSourceWorkerID = rMain.Field("ID")
                 rMain = Nothing
 
                 'Aggregate the Source
                 If Not AggrRec(mData, lngSourceID, Params) Then
                     blnClear = False
-                ElseIf lngTargetWorkerID <> 0 Then
+                ElseIf lngSourceWorkerID <> 0 Then
                     ' Looks for a payroll person already owned by the target employee. The ID<>
                     ' filter keeps the source employee's own person from being picked as its own
                     ' merge partner.
-                    rMain = mSAFConnect.Parent.InitObject("SELECT ID FROM WRPerson WHERE IDEREmployee=" & CInt(ServFunctions.ParamsValue(Params, "TargetID")) & " AND ID<>" & lngTargetWorkerID, "", "", "", SAFRecordSetType.rtFreeQuery)
-                    If Not rMain.EOF Then lngTargetID = rMain.Field("ID")
+                    rMain = mSAFConnect.Parent.InitObject("SELECT ID FROM WRPerson WHERE IDEREmployee=" & CInt(ServFunctions.ParamsValue(Params, "TargetID")) & " AND ID<>" & lngSourceWorkerID, "", "", "", SAFRecordSetType.rtFreeQuery)
+                    If Not rMain.EOF Then lngTargetWorkerID = rMain.Field("ID")
                     rMain = Nothing
                     ' The target employee has no other payroll person, so the source's person is
                     ' reattached to the target instead of being merged and deleted.
-                    If lngTargetID = 0 Then
-                        mSAFConnect.ExecuteSQL("UPDATE WRPerson SET IDEREmployee=" & CInt(ServFunctions.ParamsValue(Params, "TargetID")) & " WHERE ID=" & lngTargetWorkerID, SQLExecuteEnum.seAggrRec)
+                    If lngTargetWorkerID = 0 Then
+                        mSAFConnect.ExecuteSQL("UPDATE WRPerson SET IDEREmployee=" & CInt(ServFunctions.ParamsValue(Params, "TargetID")) & " WHERE ID=" & lngSourceWorkerID, SQLExecuteEnum.seAggrRec)
                     Else
                         ' The source person's timesheets, accounts and holdbacks are deleted
                         ' before the merge, so they are never carried over to the target person.
-                        mSAFConnect.ExecuteSQL("DELETE FROM WRPersonTimeSheet WHERE IDWRPerson=" & lngTargetWorkerID, SQLExecuteEnum.seDefault)
-                        mSAFConnect.ExecuteSQL("DELETE FROM WRPersonAccount WHERE IDWRPerson=" & lngTargetWorkerID, SQLExecuteEnum.seDefault)
-                        mSAFConnect.ExecuteSQL("DELETE FROM WRPersonHoldback WHERE IDWRPerson=" & lngTargetWorkerID, SQLExecuteEnum.seAggrRec)
-                        rMain = mSAFConnect.Parent.InitObject("WRPerson", "", "ID=" & lngTargetWorkerID, "", SAFRecordSetType.rtFreeQuery)
+                        mSAFConnect.ExecuteSQL("DELETE FROM WRPersonTimeSheet WHERE IDWRPerson=" & lngSourceWorkerID, SQLExecuteEnum.seDefault)
+                        mSAFConnect.ExecuteSQL("DELETE FROM WRPersonAccount WHERE IDWRPerson=" & lngSourceWorkerID, SQLExecuteEnum.seDefault)
+                        mSAFConnect.ExecuteSQL("DELETE FROM WRPersonHoldback WHERE IDWRPerson=" & lngSourceWorkerID, SQLExecuteEnum.seAggrRec)
+                        rMain = mSAFConnect.Parent.InitObject("WRPerson", "", "ID=" & lngSourceWorkerID, "", SAFRecordSetType.rtFreeQuery)
 
                         oTargetParams = mSAFConnect.Parent.newISAFParams()
-                        ParamsValue(oTargetParams, "TargetID") = lngTargetID
+                        ParamsValue(oTargetParams, "TargetID") = lngTargetWorkerID
 
-                        ' Merges the source payroll person (lngTargetWorkerID) into the target
-                        ' employee's person (lngTargetID), which is passed as TargetID.
-                        If Not AggrRec(rMain, lngTargetWorkerID, oTargetParams) Then
+                        ' Merges the source payroll person (lngSourceWorkerID) into the target
+                        ' employee's person (lngTargetWorkerID), which is passed as TargetID.
+                        If Not AggrRec(rMain, lngSourceWorkerID, oTargetParams) Then
                             blnClear = False
                         End If
 
@@ -214,8 +214,8 @@ Imports Mellaria.SAF.ServFunctions
                         ' The source payroll person is deleted only when both the employee
                         ' aggregation and the person aggregation succeeded. A failure leaves the
                         ' row in place.
-                        If (blnClear AndAlso lngTargetWorkerID <> 0) Then
-                            mSAFConnect.ExecuteSQL("DELETE FROM " & "WRPerson" & " WHERE ID=" & lngTargetWorkerID, SQLExecuteEnum.seAggrRec)
+                        If (blnClear AndAlso lngSourceWorkerID <> 0) Then
+                            mSAFConnect.ExecuteSQL("DELETE FROM " & "WRPerson" & " WHERE ID=" & lngSourceWorkerID, SQLExecuteEnum.seAggrRec)
                         End If
                     End If
 
