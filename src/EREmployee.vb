@@ -106,7 +106,7 @@ Imports Mellaria.SAF.ServFunctions
         Dim r As ISAFObject
 
         ' Any count above zero blocks the delete, however many payroll persons are linked.
-        r = mSAFConnect.Parent.InitObject("SELECT count(*) AS C FROM " & "WRPerson" & " WHERE IDEREmployee=" & mData.Field("ID"), "", "", "", SAFRecordSetType.rtFreeQuery)
+        r = mSAFConnect.Parent.InitObject("SELECT count(*) AS C FROM WRPerson WHERE IDEREmployee=" & mData.Field("ID"), "", "", "", SAFRecordSetType.rtFreeQuery)
         If r.Field("C") > 0 Then
             r = Nothing
             mErrorDescription = mSAFConnect.Parent.Translate("Err_DeleteEmployee", SAFLanguageEnum.ldDefault, SAFLanguageEnum.ldApplication)
@@ -215,7 +215,7 @@ Imports Mellaria.SAF.ServFunctions
                         ' aggregation and the person aggregation succeeded. A failure leaves the
                         ' row in place.
                         If (blnClear AndAlso lngSourceWorkerID <> 0) Then
-                            mSAFConnect.ExecuteSQL("DELETE FROM " & "WRPerson" & " WHERE ID=" & lngSourceWorkerID, SQLExecuteEnum.seAggrRec)
+                            mSAFConnect.ExecuteSQL("DELETE FROM WRPerson WHERE ID=" & lngSourceWorkerID, SQLExecuteEnum.seAggrRec)
                         End If
                     End If
 
@@ -669,7 +669,7 @@ Imports Mellaria.SAF.ServFunctions
         fs.Add(f)
 
         ' The query is set after the fields are defined and selects every column of EREMPLOYEE.
-        mData.Query = "SELECT * FROM " & "EREMPLOYEE"
+        mData.Query = "SELECT * FROM EREMPLOYEE"
 
     End Sub
 
