@@ -730,7 +730,7 @@ Imports Mellaria.SAF.ServFunctions
         Requery = mData.Requery(memberQuery, deep, localQuery)
     End Function
 
-    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = 0) As Boolean Implements ISAFObject.Find
+    Private Function Find(ByVal vFind As String, Optional ByVal direction As SAFFindDirectionEnum = SAFFindDirectionEnum.SAFFindDefault) As Boolean Implements ISAFObject.Find
         Find = mData.Find(vFind, direction)
     End Function
 
